@@ -224,7 +224,7 @@ Public Class NS_MedicineRequestStatus
                 RptMedDetails.DataBind()
             Else
                 DivNoData.InnerHtml = "No Results Found..."
-                RunScript("$('#DivNoData').css('display','block');", False)
+                RunScript("$('#DivNoData').css('display','block');", True)
                 RptMedDetails.DataSource = Nothing
                 RptMedDetails.DataBind()
             End If
