@@ -179,7 +179,7 @@ Public Class NS_MedicineRequestStatus
 
             End If
 
-            Me.txtPatientName.Value = Me.txtPatientName.Value.Replace("'", "''")
+            Dim sPatientName As String = Me.txtPatientName.Value.Replace("'", "''")
             If Me.txtDateFrom.Value <> "" Then
                 If Not oGenFunction.ConvertToDate(Me.txtDateFrom.Value.Trim, dtFrom, "dd/MM/yyyy") Then
                     RunScript("ShowError('Error','Invalid From Date');", False)
@@ -196,15 +196,15 @@ Public Class NS_MedicineRequestStatus
                     Exit Try
                 End If
             End If
-            ' An empty date box leaves its variable at Date.MinValue. A From date with an empty To
-            ' date therefore fails this check, while an empty From date with any To date passes.
-            If DateTime.Compare(dtFrom, dtTo) > 0 Then
+            ' An empty date box leaves its variable at Date.MinValue, which GetResults takes as no
+            ' bound, so the order is checked only when the To date is given.
+            If dtTo <> Date.MinValue AndAlso DateTime.Compare(dtFrom, dtTo) > 0 Then
                 RunScript("ShowError('Error','From Date should be less than or equal to To Date');", False)
                 LoadData = False
                 Exit Try
             End If
 
-            dt = meds.GetResults(txtPatientID.Value.Trim, txtPatientName.Value.Trim, Me.rdoSearchType.SelectedValue, dtFrom, dtTo, _
+            dt = meds.GetResults(txtPatientID.Value.Trim, sPatientName.Trim, Me.rdoSearchType.SelectedValue, dtFrom, dtTo, _
                                 Me.hdnNursingStation.Value.Trim, hdnUser.Value.Trim, Me.cmbStatus.Value)
 
             dtShow = dt.Clone
@@ -282,9 +282,10 @@ Public Class NS_MedicineRequestStatus
         ' visit.
         Me.txtDateFrom.Value = Date.Today.AddDays(-2).ToString("dd'/'MM'/'yyyy")
         Me.txtDateTo.Value = Date.Today.ToString("dd'/'MM'/'yyyy")
-        ' The search runs again only when the page was opened for one patient; otherwise the
-        ' results stay until the next search.
+        ' The search runs again, for that patient, only when the page was opened for one patient;
+        ' otherwise the results stay until the next search.
         If Len(Request("PT_NO")) > 0 Then
+            Me.txtPatientID.Value = Request("PT_NO")
             LoadData()
         End If
     End Sub
@@ -294,8 +295,8 @@ Public Class NS_MedicineRequestStatus
     End Sub
 
     ''' <summary>
-    ''' This runs the same search for pending items only and binds the repeater. Validation errors
-    ''' are shown, but exceptions are only logged and no error is shown to the user.
+    ''' This runs the same search for pending items only and binds the repeater. Errors are shown
+    ''' with ShowError, and after an exception the repeater is emptied.
     ''' </summary>
     Public Sub LoadPendingList()
         Dim oProcBLL As New NSProcedureBLL
@@ -325,7 +326,7 @@ Public Class NS_MedicineRequestStatus
                 Me.txtPatientID.Value = objPat.PatientNumberConvert(Me.txtPatientID.Value.Trim)
                 RunScript("$('#txtPatientID').val('" & HttpUtility.JavaScriptStringEncode(Me.txtPatientID.Value) & "');", False)
             End If
-            Me.txtPatientName.Value = Me.txtPatientName.Value.Replace("'", "''")
+            Dim sPatientName As String = Me.txtPatientName.Value.Replace("'", "''")
 
             If Me.txtDateFrom.Value <> "" Then
                 If Not oGenFunction.ConvertToDate(Me.txtDateFrom.Value.Trim, dtFrom, "dd/MM/yyyy") Then
@@ -339,13 +340,13 @@ Public Class NS_MedicineRequestStatus
                     Exit Sub
                 End If
             End If
-            If DateTime.Compare(dtFrom, dtTo) > 0 Then
+            If dtTo <> Date.MinValue AndAlso DateTime.Compare(dtFrom, dtTo) > 0 Then
                 RunScript("ShowError('Error','From Date should be less than or equal to To Date');", False)
                 Exit Sub
             End If
             ' The status is fixed at 1 here and cmbStatus is not read, so this list ignores the
             ' status chosen on screen.
-            dt = meds.GetResults(txtPatientID.Value.Trim, txtPatientName.Value.Trim, Me.rdoSearchType.SelectedValue, dtFrom, dtTo, _
+            dt = meds.GetResults(txtPatientID.Value.Trim, sPatientName.Trim, Me.rdoSearchType.SelectedValue, dtFrom, dtTo, _
                                  Me.hdnNursingStation.Value.Trim, hdnUser.Value.Trim, 1)
             dtShow = dt.Clone
             If dt.Rows.Count > 0 Then
@@ -371,6 +372,9 @@ Public Class NS_MedicineRequestStatus
         Catch ex As Exception
             oGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & _
                                " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            RunScript("ShowError('Error','Failed to Load Results');", False)
+            RptMedDetails.DataSource = Nothing
+            RptMedDetails.DataBind()
         End Try
     End Sub
 End Class

@@ -23,7 +23,8 @@ Public Class PageTests
         Dim sHtml As String = SignIn("")
         Assert.Equal("1,2", Rows(PostBack(sHtml, "btnSearch")))
         Assert.Equal("1", Rows(PostBack(sHtml, "btnSearch", "txtPatientID=123")))
-        Assert.Equal("1", Rows(PostBack(sHtml, "btnSearch", "txtPatientName=o'brien")))
+        ' The name is searched twice, the second time as the first left it on screen.
+        Assert.Equal("1", Rows(PostBack(PostBack(sHtml, "btnSearch", "txtPatientName=o'brien"), "btnSearch")))
         Assert.Equal("2", Rows(PostBack(sHtml, "btnSearch", "hdnNursingStation=NS2")))
         Assert.Equal("1", Rows(PostBack(sHtml, "btnSearch", "hdnUser=U1")))
         Assert.Equal("1", Rows(PostBack(sHtml, "btnSearch", "cmbStatus=1")))
@@ -47,12 +48,14 @@ Public Class PageTests
                      String.Join("|", oCleared("txtPatientID"), oCleared("cmbStatus"), oCleared("rdoSearchType"),
                                  oCleared("txtDateFrom"), oCleared("txtDateTo")))
         Assert.Equal("", Rows(PostBack(Fetch(PageUrl), "btnClear")))
-        Assert.Equal("1,2", Rows(PostBack(Fetch(PageUrl & "?PT_NO=123"), "btnClear")))
+        Assert.Equal("1", Rows(PostBack(Fetch(PageUrl & "?PT_NO=123"), "btnClear")))
     End Sub
 
     <Fact>
     Public Sub FromReportShowsPendingWhateverTheStatus()
-        Assert.Equal("1", Rows(PostBack(SignIn("?From=RPT"), "btnSearch", "cmbStatus=2")))
+        Dim sHtml As String = SignIn("?From=RPT")
+        Assert.Equal("1", Rows(PostBack(sHtml, "btnSearch", "cmbStatus=2")))
+        Assert.Equal("1", Rows(PostBack(sHtml, "btnSearch", "txtPatientName=o'brien")))
     End Sub
 
     <Fact>
