@@ -45,18 +45,6 @@ Public Class NS_MedicineRequestStatus
 
     Dim sClinicalUser As String = ""
 
-    Protected Shadows ReadOnly Property Profile() As Global.System.Web.Profile.DefaultProfile
-        Get
-            Return CType(Me.Context.Profile, Global.System.Web.Profile.DefaultProfile)
-        End Get
-    End Property
-
-    Protected Shadows ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
-        Get
-            Return CType(Me.Context.ApplicationInstance, Global.ASP.global_asax)
-        End Get
-    End Property
-
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim oGenFunction As New GenFunction
         If Not IsPostBack Then
